@@ -20,6 +20,7 @@ Partial Public Class ConnectionForm
 
         showDelete(False)
 
+        resetButton = New gButton("Επαναφορά")
         toolsPanel.Controls.Add(resetButton)
 
     End Sub
@@ -34,8 +35,11 @@ Partial Public Class ConnectionForm
 
     End Sub
 
+    ''' <summary>
+    ''' An empty host makes this machine the server again once the form is saved.
+    ''' </summary>
     Private Sub resetButtonClicked() Handles resetButton.Click
-
+        tbHost.Text = ""
     End Sub
 
     Private Sub commitUserLostFocusHandler()

@@ -313,6 +313,36 @@ Public Class FMain
     End Sub
 
     ''' <summary>
+    ''' An empty remoteHost means this machine holds the database (server), otherwise the remote
+    ''' host does (client). The provider and the connection string, with {0} for the host, come from
+    ''' the configuration. The connection is opened once to prove it; any failure leaves it offline.
+    ''' </summary>
+    Private Sub enableDB()
+        Dim mySplash As SplashScreen = TryCast(My.Application.SplashScreen, SplashScreen)
+        If Not IsNothing(mySplash) AndAlso mySplash.Visible Then mySplash.Invoke(Sub() mySplash.ShowPleaseWaitMessage())
+
+        Dim myHost As String = My.Settings.remoteHost
+        If myHost = "" Then
+            myHost = "localhost"
+            dbStatus = DB_STATUS_SERVER
+        Else
+            dbStatus = DB_STATUS_CLIENT
+        End If
+
+        Try
+            Dim myConnectionSetting = Configuration.ConfigurationManager.ConnectionStrings("AllergyMaster.My.MySettings.AllergyConnectionString")
+            Dim myConnection = Common.DbProviderFactories.GetFactory(myConnectionSetting.ProviderName).CreateConnection()
+            myConnection.ConnectionString = String.Format(My.Settings.AllergyConnectionString, myHost)
+            myConnection.Open()
+            myConnection.Close()
+            db = New AllergyDBContext(myConnection)
+        Catch ex As Exception
+            db = Nothing
+            dbStatus = DB_STATUS_OFFLINE
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' resetAll runs before db is dropped, so no card or current entity is left pointing at the
     ''' discarded context.
     ''' </summary>
@@ -607,6 +637,19 @@ Public Class FMain
     Private Sub changeCurrentCustomer(ByVal custid As Integer)
         currentCustomer = Nothing
         currentCustomer = Me.db.Pelates.Where(Function(s) s.Pid = custid).Select(Function(s) s).First
+    End Sub
+
+    ''' <summary>
+    ''' Loads the patient and hands it, with its visits and tests newest first, to the patient card,
+    ''' which is opened first where another card is up.
+    ''' </summary>
+    Private Sub changeCustomer(ByVal pid As Integer)
+        changeCurrentCustomer(pid)
+        If IsNothing(aUserCard) Then getCustomerCard()
+
+        Dim myVisits = db.Visits.Where(Function(v) v.Pid = pid).OrderByDescending(Function(v) v.Vdate).Select(Function(v) New With {.VDate = v.Vdate, .vid = v.Vid}).ToArray
+        Dim myTests = db.tests.Where(Function(t) t.Pid = pid).OrderByDescending(Function(t) t.Tdate).Select(Function(t) New With {.tdate = t.Tdate, .tid = t.Tid}).ToArray
+        aUserCard.loadCustomer(currentCustomer, myVisits, myTests)
     End Sub
 
     Private Sub addNewUser()

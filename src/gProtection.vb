@@ -16,7 +16,7 @@ Public Class gProtection
         Dim webClient = New WebClient()
         Dim responce As String = ""
         Try
-            responce = webClient.DownloadString(String.Format("http://www.beldadex.gr/isvalid.php?amid={0}", macAddress))
+            responce = webClient.DownloadString(String.Format(My.Settings.licenceUrl, macAddress))
         Catch ex As WebException
             'ignore and leave the response empty
         End Try

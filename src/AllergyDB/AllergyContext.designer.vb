@@ -289,4 +289,8 @@ Public Class AllergyDBContext
     Public Sub New(ByVal connstr As String)
         MyBase.New(connstr)
     End Sub
+    
+    Public Sub New(ByVal connection As System.Data.IDbConnection)
+        MyBase.New(connection)
+    End Sub
 End Class
