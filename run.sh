@@ -1,0 +1,41 @@
+#!/bin/bash
+# ./run.sh start   builds and starts the program, with the stand-ins of stubs/
+# ./run.sh test    builds everything, starts what the tests need and runs the tests
+set -e
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+case "$1" in
+start)
+    dotnet build -nologo -v q src/AllergyMaster.vbproj
+    dotnet build -nologo -v q stubs/licence-server/LicenceServer.vbproj
+    stubs/postgres.sh
+    # The licence server stand-in is left running for the next start.
+    if ! (exec 3<>/dev/tcp/127.0.0.1/8089) 2>/dev/null; then
+        setsid mono stubs/licence-server/bin/Debug/LicenceServer.exe 8089 >/dev/null 2>&1 < /dev/null &
+        sleep 1
+    fi
+    if [ -n "$DISPLAY" ]; then exec mono src/bin/Debug/AllergyMaster.exe; fi
+    exec xvfb-run -a -s "-screen 0 1024x768x24" mono src/bin/Debug/AllergyMaster.exe
+    ;;
+test)
+    dotnet build -nologo -v q tests/AllergyMaster.Tests.vbproj
+    stubs/postgres.sh reset
+    display=:$((90 + RANDOM % 100))
+    Xvfb $display -screen 0 1024x768x24 -nolisten tcp >/dev/null 2>&1 &
+    xvfb=$!
+    trap 'kill $xvfb' EXIT
+    sleep 1
+    runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+    set +e
+    DISPLAY=$display mono "$runner" tests/bin/Debug/AllergyMaster.Tests.dll -parallel none | tee /tmp/allergymaster-tests.log
+    rc=${PIPESTATUS[0]}
+    sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' /tmp/allergymaster-tests.log |
+        while read total errors failed skipped; do
+            echo "tests: $((total - errors - failed - skipped)) passed, $((errors + failed)) failed, $skipped skipped"
+        done
+    exit $rc
+    ;;
+*)
+    echo "usage: ./run.sh start|test"; exit 2
+    ;;
+esac
