@@ -25,15 +25,14 @@ test)
     xvfb=$!
     trap 'kill $xvfb' EXIT
     sleep 1
-    runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
-    set +e
-    DISPLAY=$display mono "$runner" tests/bin/Debug/AllergyMaster.Tests.dll -parallel none | tee /tmp/allergymaster-tests.log
-    rc=${PIPESTATUS[0]}
-    sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' /tmp/allergymaster-tests.log |
-        while read total errors failed skipped; do
-            echo "tests: $((total - errors - failed - skipped)) passed, $((errors + failed)) failed, $skipped skipped"
-        done
-    exit $rc
+    # The verdict comes from the runner's summary: after it, Mono's finalizers of the windows
+    # left open may crash the runner's exit.
+    DISPLAY=$display mono tests/bin/Debug/xunit.console.exe tests/bin/Debug/AllergyMaster.Tests.dll -noappdomain -parallel none | tee /tmp/allergymaster-tests.log || true
+    summary=$(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' /tmp/allergymaster-tests.log)
+    [ -n "$summary" ] || { echo "tests: the runner gave no summary"; exit 1; }
+    read total errors failed skipped <<< "$summary"
+    echo "tests: $((total - errors - failed - skipped)) passed, $((errors + failed)) failed, $skipped skipped"
+    [ $((errors + failed)) -eq 0 ]
     ;;
 *)
     echo "usage: ./run.sh start|test"; exit 2

@@ -42,8 +42,9 @@ Public Class StartTests
         Dim about = WaitFor(Function() OpenForm("About"), "About")
         Run(Sub()
                 Dim text = about.Controls.OfType(Of Label).First.Text
-                Assert.Contains("AllergyMaster", text)
-                Assert.Contains(Reflection.Assembly.GetAssembly(GetType(FMain)).GetName.Version.ToString, text)
+                Assert.Contains(Info.Title, text)
+                Assert.Contains(Info.Version.ToString, text)
+                Assert.Contains(Info.Description, text)
                 about.AcceptButton.PerformClick()
             End Sub)
         WaitFor(Function() OpenForm("About") Is Nothing, "About to close")
