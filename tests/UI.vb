@@ -31,12 +31,18 @@ Friend Module UI
     ''' <summary>Runs f on the UI thread and returns its result.</summary>
     Public Function Run(Of T)(ByVal f As Func(Of T)) As T
         ensureStarted()
-        Return CType(host.Invoke(f), T)
+        Try
+            Return CType(host.Invoke(f), T)
+        Catch ex As Exception
+            Throw New Exception("on the UI thread: " & ex.Message, ex)
+        End Try
     End Function
 
     Public Sub Run(ByVal a As Action)
-        ensureStarted()
-        host.Invoke(a)
+        Run(Function()
+                a()
+                Return True
+            End Function)
     End Sub
 
     ''' <summary>Starts a on the UI thread without waiting, for work that opens a modal window.</summary>
