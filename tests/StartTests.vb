@@ -51,6 +51,24 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub LicenceRejectedWarnsAndGoesOnAcceptedClearsAStoredBan()
+        Dim warning As String = Nothing
+        Dim main = StartMain("127.0.0.2", warning)
+        Assert.Contains(New gProtection().getProperMac, warning)
+        Assert.True(Run(Function() main.Visible))
+        Assert.False(Settings.isBanned)
+        Settings.isBanned = True
+        LicenceAnswer = "ACCEPTED"
+        Try
+            StartMain("127.0.0.2")
+            WaitFor(Function() Not Settings.isBanned, "the ban to be cleared")
+        Finally
+            LicenceAnswer = "REJECTED"
+            Settings.isBanned = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CommunicatorsOnOneMachineHearEachOther()
         Dim sender As AllergyCommunicator = Run(Function() New AllergyCommunicator)
         Dim receiver As AllergyCommunicator = Run(Function() New AllergyCommunicator)
