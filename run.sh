@@ -26,9 +26,15 @@ test)
     trap 'kill $xvfb' EXIT
     sleep 1
     # The verdict comes from the runner's summary: after it, Mono's finalizers of the windows
-    # left open may crash the runner's exit.
-    DISPLAY=$display mono tests/bin/Debug/xunit.console.exe tests/bin/Debug/AllergyMaster.Tests.dll -noappdomain -parallel none | tee /tmp/allergymaster-tests.log || true
-    summary=$(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' /tmp/allergymaster-tests.log)
+    # left open may crash or hang the runner's exit, so it is ended once the summary is out.
+    log=/tmp/allergymaster-tests.log
+    DISPLAY=$display mono tests/bin/Debug/xunit.console.exe tests/bin/Debug/AllergyMaster.Tests.dll -noappdomain -parallel none > $log 2>&1 &
+    runner=$!
+    tail -f $log --pid=$runner &
+    while kill -0 $runner 2>/dev/null && ! grep -q "Total: .*Time:" $log; do sleep 1; done
+    sleep 2
+    kill $runner 2>/dev/null || true
+    summary=$(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' $log)
     [ -n "$summary" ] || { echo "tests: the runner gave no summary"; exit 1; }
     read total errors failed skipped <<< "$summary"
     echo "tests: $((total - errors - failed - skipped)) passed, $((errors + failed)) failed, $skipped skipped"

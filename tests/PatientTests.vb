@@ -34,6 +34,20 @@ Public Class PatientTests
     End Sub
 
     <Fact>
+    Public Sub LeavingAFormWithUnsavedEditsAsksFirst()
+        Dim main = Online()
+        Run(Sub() Click(GetField(main, "aUserCard"), "BTCustomerAdd"))
+        Dim form = CurrentForm(main)
+        Run(Sub() CType(GetField(form, "tbLastname"), TextBox).Text = "Παπαδόπουλος")
+        Post(Sub() Click(main, "TSBCalendar"))
+        Assert.Equal("Δεν έχετε καταχωρήσει τις αλλαγές, είστε σίγουροι;", Answer(DialogResult.No))
+        Assert.Same(form, CurrentForm(main))
+        Post(Sub() Click(main, "TSBCalendar"))
+        Answer(DialogResult.Yes)
+        Assert.IsType(Of CalendarCard)(Run(Function() Shown(main)))
+    End Sub
+
+    <Fact>
     Public Sub AddSearchOpenEditAndDeleteAPatient()
         Dim main = Online()
         Run(Sub() Click(GetField(main, "aUserCard"), "BTCustomerAdd"))
