@@ -332,7 +332,7 @@ Public Class FMain
         Try
             Dim myConnectionSetting = Configuration.ConfigurationManager.ConnectionStrings("AllergyMaster.My.MySettings.AllergyConnectionString")
             Dim myConnection = Common.DbProviderFactories.GetFactory(myConnectionSetting.ProviderName).CreateConnection()
-            myConnection.ConnectionString = String.Format(My.Settings.AllergyConnectionString, myHost)
+            myConnection.ConnectionString = String.Format(myConnectionSetting.ConnectionString, myHost)
             myConnection.Open()
             myConnection.Close()
             db = New AllergyDBContext(myConnection)

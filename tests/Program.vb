@@ -76,7 +76,7 @@ Friend Module Program
     ''' <summary>A data context of its own on the server's database, connected as the program does.</summary>
     Public Function Database() As AllergyDBContext
         Dim connection = Data.Common.DbProviderFactories.GetFactory("AllergyMaster.SqlServerStandIn").CreateConnection()
-        connection.ConnectionString = String.Format(Settings.AllergyConnectionString, "localhost")
+        connection.ConnectionString = String.Format(System.Configuration.ConfigurationManager.ConnectionStrings("AllergyMaster.My.MySettings.AllergyConnectionString").ConnectionString, "localhost")
         Return New AllergyDBContext(connection)
     End Function
 

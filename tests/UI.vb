@@ -10,6 +10,7 @@ Imports System.Threading
 Friend Module UI
     Private host As Form
     Private lastError As Exception
+    Private busy As Boolean
 
     Private Sub ensureStarted()
         If host IsNot Nothing Then Return
@@ -49,7 +50,14 @@ Friend Module UI
     Public Sub Post(ByVal a As Action)
         ensureStarted()
         lastError = Nothing
-        host.BeginInvoke(a)
+        busy = True
+        host.BeginInvoke(Sub()
+                             Try
+                                 a()
+                             Finally
+                                 busy = False
+                             End Try
+                         End Sub)
     End Sub
 
     ''' <summary>Polls f on the UI thread until it gives something, or fails after the timeout.</summary>
@@ -73,8 +81,9 @@ Friend Module UI
                            Next
                            Return CStr(GetField(box, "msgbox_text"))
                        End Function)
-        ' The windows under a modal box are enabled again only once it has closed.
-        WaitFor(Function() OpenForm("MessageBoxForm") Is Nothing, "the message box to close")
+        ' The windows under a modal box are enabled again only once it has closed, and the work
+        ' that showed it goes on after that.
+        WaitFor(Function() OpenForm("MessageBoxForm") Is Nothing AndAlso Not busy, "the message box to close")
         Return text
     End Function
 
