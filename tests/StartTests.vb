@@ -3,8 +3,20 @@ Imports AllergyMaster.gUDP
 Public Class StartTests
 
     <Fact>
-    Public Sub OfflineStartLeavesOnlyConnectionAndAbout()
+    Public Sub OfflineStartShowsThePleaseWaitAndLeavesOnlyConnectionAndAbout()
+        Dim splash As SplashScreen = Run(Function() New SplashScreen)
+        ' My.Application is the UI thread's own.
+        Run(Sub()
+                splash.Show()
+                AllergyMaster.My.MyProject.Application.SplashScreen = splash
+            End Sub)
         Dim main = StartMain("127.0.0.2")
+        Run(Sub()
+                AllergyMaster.My.MyProject.Application.SplashScreen = Nothing
+                Assert.Equal(String.Format("V.{0}.{1:00}.{2}", Info.Version.Major, Info.Version.Minor, Info.Version.Build), splash.LBVersion.Text)
+                Assert.Equal("παρακαλώ περιμένετε.", splash.SplashMessage.Text)
+                splash.Close()
+            End Sub)
         Run(Sub()
                 For Each name In {"TSBCustomers", "TSBCalendar", "TSBTests", "TSBSettings"}
                     Assert.False(CType(GetField(main, name), ToolStripItem).Enabled, name)
