@@ -3,8 +3,7 @@
 # program's SQL on to. Creates, if missing, a cluster in $ALLERGYMASTER_PGDATA (default
 # ~/.allergymaster-pg; as root, the server runs as user postgres and the default is that user's
 # home), starts it on localhost port 5499 with trust authentication, and creates the database
-# "allergy" (or $ALLERGYMASTER_DB; Greek ICU collation) from ../src/AllergyDB/schema.sql. Safe to
-# run again.
+# "allergy" (Greek ICU collation) from ../src/AllergyDB/schema.sql. Safe to run again.
 #   postgres.sh         make sure it all exists and runs
 #   postgres.sh reset   also drop the database and create it anew
 #   postgres.sh stop    stop the server
@@ -13,7 +12,6 @@ BIN=/usr/lib/postgresql/15/bin
 SCHEMA=$(cd "$(dirname "$0")/../src/AllergyDB" && pwd)/schema.sql
 if [ "$(id -u)" = 0 ]; then home=~postgres; else home=$HOME; fi
 DATA=${ALLERGYMASTER_PGDATA:-$home/.allergymaster-pg}
-DB=${ALLERGYMASTER_DB:-allergy}
 [ "$1" = stop ] || mkdir -p "$DATA"
 DATA=$(cd "$DATA" && pwd)
 cd /
@@ -30,12 +28,12 @@ fi
 as_pg "$BIN/pg_ctl" -D "$DATA" status >/dev/null ||
     as_pg "$BIN/pg_ctl" -D "$DATA" -l "$DATA/server.log" -w start >/dev/null
 
-[ "$1" = reset ] && sql -d postgres -c "DROP DATABASE IF EXISTS $DB WITH (FORCE)"
-if [ -z "$(sql -d postgres -Atc "SELECT 1 FROM pg_database WHERE datname = '$DB'")" ]; then
-    sql -d postgres -c "CREATE DATABASE $DB TEMPLATE template0 LOCALE_PROVIDER icu ICU_LOCALE 'el-GR' LOCALE 'C.UTF-8'" \
-        -c "ALTER DATABASE $DB SET search_path = dbo, public"
+[ "$1" = reset ] && sql -d postgres -c "DROP DATABASE IF EXISTS allergy WITH (FORCE)"
+if [ -z "$(sql -d postgres -Atc "SELECT 1 FROM pg_database WHERE datname = 'allergy'")" ]; then
+    sql -d postgres -c "CREATE DATABASE allergy TEMPLATE template0 LOCALE_PROVIDER icu ICU_LOCALE 'el-GR' LOCALE 'C.UTF-8'" \
+        -c "ALTER DATABASE allergy SET search_path = dbo, public"
     # What T-SQL has and PostgreSQL lacks: + joins strings, and bit columns compare with 1.
-    sql -d $DB -1 -f - -f "$SCHEMA" <<'EOF'
+    sql -d allergy -1 -f - -f "$SCHEMA" <<'EOF'
 CREATE OPERATOR public.+ (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
 CREATE FUNCTION public.bool_eq_int(boolean, int) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::int = $2';
 CREATE FUNCTION public.int_eq_bool(int, boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = $2::int';

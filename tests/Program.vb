@@ -63,11 +63,9 @@ Friend Module Program
         Return IO.Path.GetFullPath(IO.Path.Combine({AppDomain.CurrentDomain.BaseDirectory, "..", "..", ".."}.Concat(parts).ToArray))
     End Function
 
-    ''' <summary>Recreates a database from the schema, as stubs/postgres.sh reset does.</summary>
-    Public Sub ResetDatabase(Optional ByVal name As String = "allergy")
-        Dim info As New ProcessStartInfo(RepoPath("stubs", "postgres.sh"), "reset") With {.UseShellExecute = False}
-        info.EnvironmentVariables("ALLERGYMASTER_DB") = name
-        Dim reset = Process.Start(info)
+    ''' <summary>Recreates the database from the schema, as stubs/postgres.sh reset does.</summary>
+    Public Sub ResetDatabase()
+        Dim reset = Process.Start(New ProcessStartInfo(RepoPath("stubs", "postgres.sh"), "reset") With {.UseShellExecute = False})
         reset.WaitForExit()
         Assert.Equal(0, reset.ExitCode)
         Npgsql.NpgsqlConnection.ClearAllPools()
