@@ -91,16 +91,6 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
-         Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.ConnectionString), _
-         Global.System.Configuration.DefaultSettingValueAttribute("Host={0};Port=5499;Database=allergy;Username=postgres")> _
-        Public ReadOnly Property AllergyConnectionString() As String
-            Get
-                Return CType(Me("AllergyConnectionString"), String)
-            End Get
-        End Property
-
-        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
-         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
          Global.System.Configuration.DefaultSettingValueAttribute("127.255.255.255")> _
         Public ReadOnly Property broadcastAddress() As String
             Get
