@@ -20,11 +20,13 @@ start)
 test)
     dotnet build -nologo -v q tests/AllergyMaster.Tests.vbproj
     stubs/postgres.sh reset
-    display=:$((90 + RANDOM % 100))
-    Xvfb $display -screen 0 1024x768x24 -nolisten tcp >/dev/null 2>&1 &
+    # Xvfb takes a free display and writes its number once it is ready.
+    ready=$(mktemp)
+    Xvfb -displayfd 3 -screen 0 1024x768x24 -nolisten tcp 3>$ready >/dev/null 2>&1 &
     xvfb=$!
     trap 'kill $xvfb' EXIT
-    sleep 1
+    until [ -s $ready ] || ! kill -0 $xvfb 2>/dev/null; do sleep 0.2; done
+    display=:$(cat $ready)
     # The verdict comes from the runner's summary: after it, Mono's finalizers of the windows
     # left open may crash or hang the runner's exit, so it is ended once the summary is out.
     log=/tmp/allergymaster-tests.log
@@ -33,7 +35,8 @@ test)
     tail -f $log --pid=$runner &
     while kill -0 $runner 2>/dev/null && ! grep -q "Total: .*Time:" $log; do sleep 1; done
     sleep 2
-    kill $runner 2>/dev/null || true
+    kill -9 $runner 2>/dev/null || true
+    wait $runner 2>/dev/null || true
     summary=$(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' $log)
     [ -n "$summary" ] || { echo "tests: the runner gave no summary"; exit 1; }
     read total errors failed skipped <<< "$summary"

@@ -10,7 +10,8 @@ Imports System.Threading
 Friend Module UI
     Private host As Form
     Private lastError As Exception
-    Private busy As Boolean
+    ''' <summary>The posted work not yet done.</summary>
+    Private pending As Integer
 
     Private Sub ensureStarted()
         If host IsNot Nothing Then Return
@@ -50,12 +51,12 @@ Friend Module UI
     Public Sub Post(ByVal a As Action)
         ensureStarted()
         lastError = Nothing
-        busy = True
+        Interlocked.Increment(pending)
         host.BeginInvoke(Sub()
                              Try
                                  a()
                              Finally
-                                 busy = False
+                                 Interlocked.Decrement(pending)
                              End Try
                          End Sub)
     End Sub
@@ -75,15 +76,22 @@ Friend Module UI
     ''' <summary>Waits for a message box, presses its button of that result and returns its text.</summary>
     Public Function Answer(ByVal aResult As DialogResult) As String
         Dim box = WaitFor(Function() OpenForm("MessageBoxForm"), "a message box")
-        Dim text = Run(Function()
-                           For Each b As Button In GetField(box, "buttons")
-                               If b IsNot Nothing AndAlso b.Text = aResult.ToString Then b.PerformClick()
-                           Next
-                           Return CStr(GetField(box, "msgbox_text"))
-                       End Function)
-        ' The windows under a modal box are enabled again only once it has closed, and the work
-        ' that showed it goes on after that.
-        WaitFor(Function() OpenForm("MessageBoxForm") Is Nothing AndAlso Not busy, "the message box to close")
+        Dim press = Function()
+                        For Each b As Button In GetField(box, "buttons")
+                            If b IsNot Nothing AndAlso b.Text = aResult.ToString Then b.PerformClick()
+                        Next
+                        Return CStr(GetField(box, "msgbox_text"))
+                    End Function
+        Dim text = Run(press)
+        ' A press that comes while Mono is still showing the box can be lost, so the box is pressed
+        ' again while it stays up. The windows under a modal box are enabled again only once it has
+        ' closed, and the work that showed it goes on after that.
+        Dim polls = 0
+        WaitFor(Function()
+                    polls += 1
+                    If box.Visible AndAlso polls Mod 10 = 0 Then press()
+                    Return OpenForm("MessageBoxForm") Is Nothing AndAlso pending = 0
+                End Function, "the message box to close")
         Return text
     End Function
 
