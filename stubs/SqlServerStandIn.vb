@@ -245,8 +245,9 @@ Namespace SqlServerStandIn
             sql = Regex.Replace(sql, "\[(\w+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             ' SELECT [DISTINCT] TOP (n) … → SELECT [DISTINCT] … LIMIT n, at the end of that SELECT: the
             ' ) that closes the parenthesis it stands in, a ; or the end.
-            Dim top = Regex.Match(sql, "(SELECT (DISTINCT )?)TOP \(([^)]+)\) ", RegexOptions.IgnoreCase)
-            While top.Success
+            Do
+                Dim top = Regex.Match(sql, "(SELECT (DISTINCT )?)TOP \(([^)]+)\) ", RegexOptions.IgnoreCase)
+                If Not top.Success Then Exit Do
                 Dim start = top.Index + top.Length, i = start, depth = 0
                 While i < sql.Length
                     If sql(i) = "("c Then depth += 1
@@ -255,8 +256,7 @@ Namespace SqlServerStandIn
                     i += 1
                 End While
                 sql = sql.Substring(0, top.Index) & top.Groups(1).Value & sql.Substring(start, i - start) & " LIMIT " & top.Groups(3).Value & sql.Substring(i)
-                top = Regex.Match(sql, "(SELECT (DISTINCT )?)TOP \(([^)]+)\) ", RegexOptions.IgnoreCase)
-            End While
+            Loop
             Return sql
         End Function
     End Class

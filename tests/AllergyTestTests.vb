@@ -59,10 +59,7 @@ Public Class AllergyTestTests
 
         ' The report: each category once before its fields, the empty field without a value.
         Run(Sub() CType(GetField(GetField(main, "aUserCard"), "LBTests"), ListBox).SelectedIndex = 0)
-        Post(Sub() Click(GetField(main, "aUserCard"), "BTTestPrint"))
-        Dim preview = WaitFor(Function() OpenForm("PrintPreviewDialog"), "the print preview")
-        Dim text = CStr(Run(Function() preview.Tag))
-        Run(Sub() preview.Close())
+        Dim text = PrintPreview(main, "BTTestPrint")
         Assert.Contains("Βασιλείου Νίκος", text)
         Assert.Contains("Δερματικά Αεροαλλεργιογόνα 1. Ακάρεα 2. Γάτα 2+ Τροφές 3. Αυγό 1+", System.Text.RegularExpressions.Regex.Replace(text, "\s+", " "))
         Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(text, "Αεροαλλεργιογόνα").Count)

@@ -122,6 +122,15 @@ Friend Module Program
                    End Function)
     End Function
 
+    ''' <summary>Presses a print button of the patient card and returns the text of the preview it shows.</summary>
+    Public Function PrintPreview(ByVal main As FMain, ByVal button As String) As String
+        Post(Sub() Click(GetField(main, "aUserCard"), button))
+        Dim preview = WaitFor(Function() OpenForm("PrintPreviewDialog"), "the print preview")
+        Dim text = CStr(Run(Function() preview.Tag))
+        Run(Sub() preview.Close())
+        Return text
+    End Function
+
     ''' <summary>The card or form now shown in the main window's panel.</summary>
     Public Function Shown(ByVal main As FMain) As Control
         Return Run(Function() main.mainPanel.Controls.Cast(Of Control).FirstOrDefault)

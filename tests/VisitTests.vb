@@ -96,10 +96,7 @@ Public Class VisitTests
             Run(Sub() Click(GetField(main, "aUserCard"), "BTVisitAdd"))
             commitVisit(main, visitHour, 0, "Επίσκεψη " & visitHour)
         Next
-        Post(Sub() Click(GetField(main, "aUserCard"), "BTCustomerPrint"))
-        Dim preview = WaitFor(Function() OpenForm("PrintPreviewDialog"), "the print preview")
-        Dim text = CStr(Run(Function() preview.Tag))
-        Run(Sub() preview.Close())
+        Dim text = PrintPreview(main, "BTCustomerPrint")
         Assert.Contains("Δρ. Ιωάννου", text)
         Assert.Contains("210 5555555", text)
         Assert.Contains("Βασιλείου Νίκος", text)
