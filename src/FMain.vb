@@ -193,6 +193,8 @@ Public Class FMain
             End If
 
         End If
+        ' Application.Exit and Application.Restart above have closed this form: build nothing on it.
+        If Me.IsDisposed Then Exit Sub
 
         ' Δημιουργησε τα αντικειμενα του αριστερου menu
         prepareTools()

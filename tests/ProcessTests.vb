@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net
 Imports System.Security.Cryptography
 Imports System.Text.RegularExpressions
 Imports Npgsql
@@ -11,6 +10,8 @@ Imports Npgsql
 Public Class ProcessTests
     ''' <summary>The user settings of the last run, as it saved them.</summary>
     Private savedSettings As String
+    ''' <summary>Whether a process of the last run's program was still running after it ended.</summary>
+    Private restarted As Boolean
 
     Public Sub New()
         ResetDatabase()
@@ -29,9 +30,13 @@ Public Class ProcessTests
 
     ''' <summary>
     ''' Runs the program as the server, or as a client of remoteHost, answering its message boxes
-    ''' with Return until it ends by itself; returns how many it showed.
+    ''' with Return until it ends by itself; returns whether it showed one. The tests' licence server
+    ''' gives it answer, REJECTED as the stand-in of a user's start does. Mono still raises Shown on
+    ''' a main window closed in its Load, so the licence warning of a program that ends may flash.
     ''' </summary>
-    Private Function RunProgram(Optional ByVal remoteHost As String = "", Optional ByVal licenceUrl As String = "http://127.0.0.1:1/") As Integer
+    Private Function RunProgram(Optional ByVal remoteHost As String = "", Optional ByVal answer As String = "REJECTED") As Boolean
+        startLicenceServer()
+        LicenceAnswer = answer
         Dim dir = Path.Combine(Path.GetTempPath(), "allergymaster-" & Guid.NewGuid.ToString("N"))
         Dim home = Path.Combine(dir, "home"), exe = Path.Combine(dir, "AllergyMaster.exe"), bin = AppDomain.CurrentDomain.BaseDirectory
         ' Mono takes no user settings from the exe's configuration, only from its user.config, in a
@@ -46,7 +51,7 @@ Public Class ProcessTests
             File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
         Next
         File.WriteAllText(exe & ".config", Regex.Replace(File.ReadAllText(Path.Combine(bin, "AllergyMaster.Tests.dll.config")), "<setting name=""licenceUrl"".*?</setting>",
-                                                         String.Format(setting, "licenceUrl", licenceUrl), RegexOptions.Singleline))
+                                                         String.Format(setting, "licenceUrl", Settings.licenceUrl), RegexOptions.Singleline))
 
         Dim display = ""
         Dim start = Function(file As String, args As String)
@@ -65,21 +70,27 @@ Public Class ProcessTests
                 If xvfb.StandardOutput.ReadLine() IsNot Nothing Then Exit For
             Next
             program = start("mono", exe)
-            Dim deadline = Now.AddSeconds(60), boxes As New HashSet(Of String)
+            Dim deadline = Now.AddSeconds(60), shown = False
             Do Until program.WaitForExit(500)
                 Assert.True(Now < deadline, "the program has not ended")
                 ' A message box is a visible window with a button OK.
                 Dim ok = start("xdotool", "search --onlyvisible --name ^OK$").StandardOutput.ReadToEnd.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
                 If ok.Any Then start("xdotool", "key Return").WaitForExit()
-                boxes.UnionWith(ok)
+                shown = shown Or ok.Any
             Loop
+            restarted = start("pgrep", "-f " & dir).StandardOutput.ReadToEnd <> ""
             savedSettings = File.ReadAllText(userConfig)
-            Return boxes.Count
+            Return shown
         Finally
-            If program IsNot Nothing AndAlso Not program.HasExited Then program.Kill()
-            ' Its X clients, such as a process of Application.Restart, end with Xvfb, which removes
-            ' its lock when terminated, not killed.
-            If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then Process.Start("kill", CStr(xvfb.Id)).WaitForExit()
+            LicenceAnswer = "REJECTED"
+            ' Every process of the run, such as one of Application.Restart that is still starting,
+            ' ends here: left over, it would take the next run's display of the same number. Xvfb
+            ' removes its lock when terminated, not killed, and is waited for.
+            Process.Start("pkill", "-f " & dir).WaitForExit()
+            If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then
+                Process.Start("kill", CStr(xvfb.Id)).WaitForExit()
+                xvfb.WaitForExit()
+            End If
             Directory.Delete(dir, True)
         End Try
     End Function
@@ -89,7 +100,8 @@ Public Class ProcessTests
     Public Sub ServerUpgradesVersion4AndRestarts()
         Sql("UPDATE settings SET dbversion = 4; INSERT INTO ttypes (ttypeid, description) VALUES (1, 'T');" &
             "INSERT INTO tdatatypes (ttypeid, orderid) VALUES (1, 1), (1, 0), (1, 2), (1, 0)")
-        Assert.Equal(0, RunProgram())
+        RunProgram()
+        Assert.True(restarted)
         Assert.Equal(5, Sql("SELECT dbversion FROM settings"))
         Assert.Equal("3,1,4,2", Sql("SELECT string_agg(orderid::text, ',' ORDER BY tdatatypeid) FROM tdatatypes"))
     End Sub
@@ -104,7 +116,7 @@ Public Class ProcessTests
             "ALTER TABLE tests ALTER tdate TYPE timestamp(3);" &
             "ALTER TABLE pelates ALTER joindate TYPE timestamp(3), ALTER amka TYPE varchar(11), ALTER amka SET NOT NULL, ALTER hallergy TYPE varchar(100);" &
             "ALTER TABLE visits ALTER vdate TYPE timestamp(3), ALTER vdate SET NOT NULL, ALTER notes TYPE varchar(500)")
-        Assert.Equal(0, RunProgram())
+        RunProgram()
         Assert.Equal(5, Sql("SELECT dbversion FROM settings"))
         Assert.Equal(version5, CStr(Sql(schema)))
     End Sub
@@ -113,22 +125,13 @@ Public Class ProcessTests
     <Theory, InlineData(4, "127.0.0.1"), InlineData(6, "")>
     Public Sub IncompatibleVersionShowsAMessageAndEnds(ByVal version As Integer, ByVal remoteHost As String)
         Sql("UPDATE settings SET dbversion = @p0", version)
-        Assert.Equal(1, RunProgram(remoteHost))
+        Assert.True(RunProgram(remoteHost))
         Assert.Equal(version, Sql("SELECT dbversion FROM settings"))
     End Sub
 
     <Fact>
     Public Sub BannedLicenceWarnsEndsAndStoresTheBan()
-        Dim free As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        free.Start()
-        Dim url = "http://127.0.0.1:" & CType(free.LocalEndpoint, IPEndPoint).Port & "/"
-        free.Stop()
-        Using licence As New HttpListener
-            licence.Prefixes.Add(url)
-            licence.Start()
-            Threading.Tasks.Task.Run(Sub() licence.GetContext().Response.Close(Text.Encoding.ASCII.GetBytes("BANNED"), True))
-            Assert.Equal(1, RunProgram(licenceUrl:=url & "isvalid.php?amid={0}"))
-        End Using
+        Assert.True(RunProgram(answer:="BANNED"))
         Assert.Matches("""isBanned""[^>]*>\s*<value>True</value>", savedSettings)
     End Sub
 End Class

@@ -20,7 +20,7 @@ Friend Module Program
         Return AllergyMaster.My.MySettings.Default
     End Function
 
-    Private Sub startLicenceServer()
+    Public Sub startLicenceServer()
         If licenceServer IsNot Nothing Then Return
         ' The settings count as upgraded already: Upgrade would reload them over the tests' values.
         Settings.isUpgraded = True
