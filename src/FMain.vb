@@ -607,6 +607,8 @@ Public Class FMain
         If dbStatus <> DB_STATUS_OFFLINE Then
             enableDBTools()
             returnFromConnection()
+        Else
+            getConnectionCard()
         End If
     End Sub
 

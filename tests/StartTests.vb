@@ -39,11 +39,16 @@ Public Class StartTests
                 Click(form, "commitButton")
             End Sub)
         Assert.Equal("127.0.0.3", Settings.remoteHost)
+        form = CType(Run(Function() GetField(main, "currentPanel")), ConnectionForm)
         Run(Sub()
-                Assert.Same(GetField(main, "aConnectionCard"), Shown(main))
+                Dim card = Assert.IsType(Of gInsideWindow)(Shown(main))
+                Assert.Same(GetField(main, "aConnectionCard"), card)
+                Assert.Same(card.getPanel, form.Parent)
+                Assert.Equal("127.0.0.3", CType(GetField(form, "tbHost"), TextBox).Text)
                 Assert.False(CType(GetField(main, "TSBCustomers"), ToolStripItem).Enabled)
                 Click(form, "resetButton")
-                Assert.Equal("", CType(GetField(form, "tbHost"), TextBox).Text)
+                Click(form, "commitButton")
+                Assert.Equal(String.Format("{0} [{1}]", Info.Title, Environment.MachineName), main.Text)
             End Sub)
     End Sub
 
