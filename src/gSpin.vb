@@ -7,8 +7,6 @@ Public Class gSpin
         Me.Maximum = aMaximum
         Me.Increment = anIncrement
         Me.ReadOnly = True
-        Me.AutoSize = True
-        Me.TextAlign = HorizontalAlignment.Right
         Me.Dock = DockStyle.Fill
     End Sub
 End Class
