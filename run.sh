@@ -6,6 +6,8 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 case "$1" in
 start)
+    # Without a display the whole start runs under xvfb-run, which keeps one until the start ends.
+    [ -n "$DISPLAY" ] || exec xvfb-run -a -s "-screen 0 1024x768x24" "$0" start
     dotnet build -nologo -v q src/AllergyMaster.vbproj
     dotnet build -nologo -v q stubs/licence-server/LicenceServer.vbproj
     stubs/postgres.sh
@@ -14,8 +16,9 @@ start)
         setsid mono stubs/licence-server/bin/Debug/LicenceServer.exe 8089 >/dev/null 2>&1 < /dev/null &
         sleep 1
     fi
-    if [ -n "$DISPLAY" ]; then exec mono src/bin/Debug/AllergyMaster.exe; fi
-    exec xvfb-run -a -s "-screen 0 1024x768x24" mono src/bin/Debug/AllergyMaster.exe
+    mono src/bin/Debug/AllergyMaster.exe || true
+    # After Application.Restart the program goes on in a new process: the start ends with it.
+    while pgrep -f src/bin/Debug/AllergyMaster.exe >/dev/null; do sleep 1; done
     ;;
 test)
     dotnet build -nologo -v q tests/AllergyMaster.Tests.vbproj
