@@ -151,7 +151,6 @@ Public Class FMain
                                     myCounter += 1
                                 Next
                             Next
-                            Application.Restart()
                             myCurrentDBVersion += 1
                         Catch myError02 As Exception
                             MessageBox.Show(myError02.Message)
@@ -169,9 +168,11 @@ Public Class FMain
                     ' Τελική αποθήκευση
                     Try
                         ' This stores whatever version was reached, even after a failed step, so
-                        ' the next start on the server resumes from that step.
+                        ' the next start on the server resumes from that step. Once the last step
+                        ' is stored, the program restarts on the upgraded database.
                         Const myQuery As String = "update [Allergy].[dbo].[Settings] set dbversion={0};"
                         db.ExecuteCommand(myQuery, myCurrentDBVersion)
+                        If myCurrentDBVersion = APP_DB_VERSION Then Application.Restart()
                     Catch myError3 As Exception
                         MessageBox.Show(myError3.Message)
                         tmpIsDBVersionCorrect = False
@@ -930,7 +931,7 @@ Public Class FMain
             ' Newlines become <br /> so multi-line treatment text keeps its lines in the HTML
             ' report.
             If i.Treatment <> "" Then treatment = String.Concat("<span class='visitsTreatmentTitle'>Θεραπεία:</span> ", i.Treatment.Replace(vbNewLine, "<br />"))
-            visitsHtml &= String.Format("<p class='visitsDate'>{0}</p><p class='visitsNotes'>{1}</p><p class='visitsTreatment'>{2}</p>", i.Vdate, i.Notes.Replace(vbNewLine, "<br />"), treatment)
+            visitsHtml &= String.Format("<p class='visitsDate'>{0}</p><p class='visitsNotes'>{1}</p><p class='visitsTreatment'>{2}</p>", i.Vdate, If(i.Notes, "").Replace(vbNewLine, "<br />"), treatment)
         Next
 
         Dim tmpHTML As String = My.Resources.TMClientReport
@@ -943,11 +944,11 @@ Public Class FMain
         ' Today is turned into text with the current culture's date format.
         tmpHTML = tmpHTML.Replace("#theDate#", Today)
         tmpHTML = tmpHTML.Replace("#pName#", String.Format("{0} {1} ({2})", currentCustomer.Lastname, currentCustomer.Firstname, currentCustomer.Fathersname))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Διεύθυνση", currentCustomer.Address.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Τηλέφωνο", currentCustomer.Phones.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Ασφάλεια", currentCustomer.Insurance.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("AMKA", currentCustomer.Amka.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Εργασία", currentCustomer.Job.ToString))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Διεύθυνση", currentCustomer.Address))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Τηλέφωνο", currentCustomer.Phones))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Ασφάλεια", currentCustomer.Insurance))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("AMKA", currentCustomer.Amka))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Εργασία", currentCustomer.Job))
         Dim clientAge As String = ""
         If IsNothing(currentCustomer.Birthdate) = False Then
             Dim myDateBirth As Date = currentCustomer.Birthdate
@@ -956,20 +957,20 @@ Public Class FMain
             clientAge = String.Format("{0} ({1})", Today.Year - myDateBirth.Year, myDateBirth.Year)
             clientHtml = String.Concat(clientHtml, printGetUserdata("Ηλικία", clientAge))
         End If
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Οικ. ιατρός", currentCustomer.Familydoctor.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Οικ. ιστορικό", currentCustomer.Familyhistory.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Συμπτώματα χρονικά", currentCustomer.Yearlysymptoms.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Συμπτώματα ημέρας", currentCustomer.Dailysymptoms.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Επαφή με ζώα", currentCustomer.Animalcontact.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Φαρμ. αλλεργία", currentCustomer.Pallergy.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Τροφ. αλλεργία", currentCustomer.Fallergy.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Αλλ. στα υμενόπτερα", currentCustomer.Hallergy.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Θεραπεία", currentCustomer.Treatment.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Εγχειρήσεις", currentCustomer.Operations.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Απόχρεμψη", currentCustomer.Apoxrempsi.ToString))
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Κάπνισμα", currentCustomer.Smokinghabit.ToString))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Οικ. ιατρός", currentCustomer.Familydoctor))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Οικ. ιστορικό", currentCustomer.Familyhistory))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Συμπτώματα χρονικά", currentCustomer.Yearlysymptoms))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Συμπτώματα ημέρας", currentCustomer.Dailysymptoms))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Επαφή με ζώα", currentCustomer.Animalcontact))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Φαρμ. αλλεργία", currentCustomer.Pallergy))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Τροφ. αλλεργία", currentCustomer.Fallergy))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Αλλ. στα υμενόπτερα", currentCustomer.Hallergy))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Θεραπεία", currentCustomer.Treatment))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Εγχειρήσεις", currentCustomer.Operations))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Απόχρεμψη", currentCustomer.Apoxrempsi))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Κάπνισμα", currentCustomer.Smokinghabit))
 
-        clientHtml = String.Concat(clientHtml, printGetUserdata("Σημειώσεις", currentCustomer.Notes.ToString))
+        clientHtml = String.Concat(clientHtml, printGetUserdata("Σημειώσεις", currentCustomer.Notes))
         tmpHTML = tmpHTML.Replace("#userData#", clientHtml)
 
         tmpHTML = tmpHTML.Replace("#visitsData#", visitsHtml)

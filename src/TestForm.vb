@@ -241,13 +241,13 @@ Public Class TestForm
     Protected Overrides Sub commitButtonClicked()
         ' Ensure that input is valid
         If validateData() Then
+            currentTest.Tdate = mcTDate.Value
             If forUpdate Then
                 ' An update replaces every stored value of this test: all old rows are deleted
                 ' here, and blank cells are not re-inserted below, so clearing a cell removes its
                 ' value.
                 db.tdata.DeleteAllOnSubmit(From t In db.tdata Where t.Tid = currentTest.Tid Select t)
             Else
-                currentTest.Tdate = mcTDate.Value
                 db.tests.InsertOnSubmit(currentTest)
             End If
             ' This submit runs before any Tdata row is built, so for a new test its Tid is read

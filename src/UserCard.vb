@@ -81,7 +81,7 @@ Public Class UserCard
         WUserDetails.getPanel.Controls.Clear()
 
         Dim c1 As New gDisplayPanel(10)
-        c1.smartAdd("Ημ/νία γέννησης:", CDate(customer.Birthdate).ToShortDateString, False)
+        c1.smartAdd("Ημ/νία γέννησης:", customer.Birthdate?.ToShortDateString, False)
         c1.smartAdd("Όνομα πατρός:", customer.Fathersname, False)
         c1.smartAdd("Όνομα μητρός:", customer.Mothersname, False)
         c1.smartAdd("Ασφάλεια:", customer.Insurance, False)
@@ -276,6 +276,9 @@ Public Class UserCard
         prepareUserDetailsBox()
         prepareVisitBox(vDates)
         prepareTestBox(tDates)
+        ' The toolbars have moved to the new boxes, so the previous patient's panel is disposed
+        ' with all that is left in it.
+        If Not IsNothing(pMain) Then pMain.Dispose()
 
         WPrescriptions = New gInsideWindow("Φάρμακα")  ' Δημιουργούμε ένα box
 

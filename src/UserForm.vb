@@ -40,6 +40,7 @@ Public Class UserForm
 
     Private WithEvents xbFamilySmokers As CheckBox
     Private WithEvents cbSmoking As ComboBox
+    Private birthdateChanged As Boolean = False
 
     ''' <summary>
     ''' aUser must not be Nothing. Its fields are read here when isForUpdate is true, and it is
@@ -110,7 +111,7 @@ Public Class UserForm
             tbHAllergy.Text = currentUser.Hallergy
             tbOperations.Text = currentUser.Operations
             ' When no birth date is stored, the picker keeps its own default value. Commit writes
-            ' the picker's value back unconditionally.
+            ' the picker's value back only once it has changed, so no date is invented.
             If Not IsNothing(currentUser.Birthdate) Then
                 mcBirthdate.Value = currentUser.Birthdate
             End If
@@ -185,7 +186,7 @@ Public Class UserForm
         currentUser.Fallergy = tbFAllergy.Text
         currentUser.Hallergy = tbHAllergy.Text
         currentUser.Operations = tbOperations.Text
-        currentUser.Birthdate = mcBirthdate.Value
+        If birthdateChanged Then currentUser.Birthdate = mcBirthdate.Value
         currentUser.Notes = tbNotes.Text
         currentUser.Familysmokers = xbFamilySmokers.Checked
         ' Joindate is set only for new records, so editing never moves a patient's original join
@@ -200,6 +201,10 @@ Public Class UserForm
 
     Private Sub commitUserLostFocusHandler()
         labelPanel.setError("")
+    End Sub
+
+    Private Sub birthdateChangedHandler() Handles mcBirthdate.ValueChanged
+        birthdateChanged = True
     End Sub
 
     ''' <summary>

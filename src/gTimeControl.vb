@@ -45,7 +45,8 @@ Public Class gTimeControl
 
     Public Sub setTime(ByVal aDate As Date)
         udHour.Value = aDate.Hour
-        udMin.Value = aDate.Minute
+        ' The spinner ends at 55, so a later minute shows as 55.
+        udMin.Value = Math.Min(aDate.Minute, udMin.Maximum)
     End Sub
 
     Private Sub hasChanged() Handles udHour.ValueChanged, udMin.ValueChanged

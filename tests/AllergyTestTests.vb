@@ -53,9 +53,11 @@ Public Class AllergyTestTests
                 Assert.Equal("3+", grid.Rows(0)("VALUE"))
                 grid.Rows(0)("VALUE") = DBNull.Value
                 grid.Rows(1)("VALUE") = "2+"
+                CType(GetField(form, "mcTDate"), DateTimePicker).Value = Today.AddDays(-3)
             End Sub)
         Commit(form)
         Assert.Equal({"2+", "1+"}, values())
+        Assert.Equal(Today.AddDays(-3), Database.tests.Single.Tdate.Value)
 
         ' The report: each category once before its fields, the empty field without a value.
         Run(Sub() CType(GetField(GetField(main, "aUserCard"), "LBTests"), ListBox).SelectedIndex = 0)

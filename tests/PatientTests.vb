@@ -78,8 +78,13 @@ Public Class PatientTests
                 Assert.False(found.Visible)
                 Click(card, "BTCustomerEdit")
             End Sub)
+        Dim shownPatient = CType(Run(Function() GetField(card, "pMain")), Control)
         Commit(CurrentForm(main), "tbPhones", "210 7654321")
         Assert.Equal("210 7654321", Database.Pelates.Single(Function(p) p.Lastname = "Παπαδόπουλος").Phones)
+        ' The birth date picker, left untouched on adding and on editing, stores no date; the
+        ' reloaded patient's panel replaces the one shown before, which is disposed.
+        Assert.Null(Database.Pelates.Single(Function(p) p.Lastname = "Παπαδόπουλος").Birthdate)
+        Assert.True(Run(Function() shownPatient.IsDisposed))
 
         ' Deleting asks first, and takes the patient's visits and tests with it.
         Dim pid = Database.Pelates.Single(Function(p) p.Lastname = "Παπαδόπουλος").Pid

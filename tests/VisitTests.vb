@@ -58,6 +58,16 @@ Public Class VisitTests
         Post(Sub() Click(GetField(main, "aUserCard"), "BTVisitDelete"))
         Answer(DialogResult.Yes)
         Assert.Equal({"Έλεγχος"}, Database.Visits.Select(Function(v) v.Notes).ToArray)
+
+        ' A visit stored at a minute past the time control's last step opens at that step.
+        Using db = Database()
+            db.Visits.InsertOnSubmit(New AllergyDB.Visits With {.Pid = db.Pelates.Single(Function(p) p.Lastname = "Αντωνίου").Pid, .Vdate = Today.AddHours(12).AddMinutes(57), .Duration = 10})
+            db.SubmitChanges()
+        End Using
+        OpenPatient(main, "Αντ")
+        selectVisit(main, 0)
+        Run(Sub() Click(GetField(main, "aUserCard"), "BTVisitEdit"))
+        Assert.Equal(55, Run(Function() CType(GetField(CurrentForm(main), "gtcVisitTime"), gTimeControl).getMin))
     End Sub
 
     <Fact>
@@ -91,18 +101,22 @@ Public Class VisitTests
         Assert.IsType(Of SettingsCard)(Run(Function() Shown(main)))
         Commit(CurrentForm(main), "tbDrname", "Δρ. Ιωάννου", "tbDrphone", "210 5555555")
         Assert.Equal("210 5555555", Database.settings.Single.Drphone)
-        PatientTests.AddPatient(main, "Βασιλείου", "Νίκος")
-        For Each visitHour In {9, 10}
-            Run(Sub() Click(GetField(main, "aUserCard"), "BTVisitAdd"))
-            commitVisit(main, visitHour, 0, "Επίσκεψη " & visitHour)
-        Next
+        ' A patient and a visit stored with empty fields (the columns allow null) print as well.
+        Using db = Database()
+            Dim patient As New AllergyDB.Pelates With {.Lastname = "Βασιλείου", .Firstname = "Νίκος", .Birthdate = New Date(1990, 5, 1), .Joindate = Now}
+            patient.Visits.AddRange({New AllergyDB.Visits With {.Vdate = Today.AddHours(9), .Notes = "Επίσκεψη 9"},
+                                     New AllergyDB.Visits With {.Vdate = Today.AddHours(10), .Treatment = "Αντιισταμινικά"}})
+            db.Pelates.InsertOnSubmit(patient)
+            db.SubmitChanges()
+        End Using
+        OpenPatient(main, "Βασ")
         Dim text = PrintPreview(main, "BTCustomerPrint")
         Assert.Contains("Δρ. Ιωάννου", text)
         Assert.Contains("210 5555555", text)
         Assert.Contains("Βασιλείου Νίκος", text)
-        Assert.Contains(String.Format("Ηλικία:{0}0 ({1})", vbTab, Today.Year), text)
+        Assert.Contains(String.Format("Ηλικία:{0}{1} (1990)", vbTab, Today.Year - 1990), text)
         Assert.DoesNotContain("AMKA", text)
         Assert.Contains("Επίσκεψη 9", text)
-        Assert.Contains("Επίσκεψη 10", text)
+        Assert.Contains("Θεραπεία: Αντιισταμινικά", text)
     End Sub
 End Class
