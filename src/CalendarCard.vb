@@ -67,11 +67,10 @@ Partial Public Class CalendarCard
 
         AddHandler DTDateChanger.ValueChanged, AddressOf DTDateChanger_ValueChanged
 
-        LBCVisits.Visible = False
-
         ' Assigning the WithEvents field moves the Handles DoubleClick wiring onto this new list
         ' box.
         LBCVisits = New ListBox
+        LBCVisits.Visible = False
         LBCVisits.Dock = DockStyle.Fill
         LBCVisits.Items.AddRange(cVisits)
         LBCVisits.DisplayMember = "vEntry"

@@ -986,6 +986,7 @@ Public Class FMain
 
         Dim PDocument As New PrintPreviewDialog
         wb.ShowPrintPreviewDialog()
+        wb.Dispose()
 
 
     End Sub
@@ -1045,6 +1046,7 @@ Public Class FMain
 
         Dim PDocument As New PrintPreviewDialog
         wb.ShowPrintPreviewDialog()
+        wb.Dispose()
     End Sub
 #End Region
 

@@ -73,6 +73,8 @@ Public Class gInsideWindow
         e.DrawLine(borderPen, New Point(2, titleHeight), New Point(Me.Width - 2, titleHeight))
 
         e.DrawString(title, Me.Font, System.Drawing.Brushes.Black, New Point(6, 5))
+        borderPen.Dispose()
+        titleGradientBrush.Dispose()
 
 
     End Sub
@@ -81,7 +83,9 @@ Public Class gInsideWindow
         MyBase.OnResize(eventargs)
 
         ' The title bar and border follow Width and Height, so they are redrawn on every resize.
-        drawGraphics(Me.CreateGraphics())
+        Using g As Graphics = Me.CreateGraphics()
+            drawGraphics(g)
+        End Using
 
     End Sub
 

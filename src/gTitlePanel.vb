@@ -43,5 +43,6 @@ Public Class gTitlePanel
         MyBase.OnPaint(e)
         Dim bottomBorderPEn As New Pen(Color.FromArgb(141, 214, 217))
         e.Graphics.DrawLine(bottomBorderPEn, New Point(4, 25), New Point(570, 25))
+        bottomBorderPEn.Dispose()
     End Sub
 End Class
