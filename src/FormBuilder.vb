@@ -32,8 +32,8 @@ Public Class FormBuilder
     ''' </summary>
     Public Function getNewVisitPanel(ByRef aCustomer As AllergyDB.Pelates, ByRef aNewVisit As AllergyDB.Visits) As Panel
         labelPanel.setTitle(aCustomer.Lastname & " " & aCustomer.Firstname & " | Επίσκεψη")
-        Dim myPUVisitPanel As New VisitForm(Me.labelPanel, aNewVisit, aCustomer.Pid, False)
-        Return myPUVisitPanel
+        Dim myPNewVisitPanel As New VisitForm(Me.labelPanel, aNewVisit, aCustomer.Pid, False)
+        Return myPNewVisitPanel
     End Function
 
     Public Function getUpdateVisitPanel(ByRef aCustomer As AllergyDB.Pelates, ByRef aVisit As AllergyDB.Visits) As Panel

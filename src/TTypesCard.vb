@@ -62,7 +62,7 @@ Public Class TTypesCard
         TSMain.Width = Me.Width - 2
         TSMain.Dock = DockStyle.Top
 
-        Dim TTs2 As New ToolStripSeparator
+        Dim sep1 As New ToolStripSeparator
 
         'test types combo box------------------------
         CBTTypes = New ToolStripComboBox
@@ -77,15 +77,15 @@ Public Class TTypesCard
         BTTypeAdd = New ToolStripButton
         BTTypeEdit = New ToolStripButton
 
-        BTTypeAdd.Image = My.Resources.Resources.add
-        BTTypeEdit.Image = My.Resources.Resources.edit
+        BTTypeAdd.Image = My.Resources.add
+        BTTypeEdit.Image = My.Resources.edit
 
         'first disable edit button
         BTTypeEdit.Enabled = False
 
         'add to toolstrip
         TSMain.Items.Add(CBTTypes)
-        TSMain.Items.Add(TTs2)
+        TSMain.Items.Add(sep1)
         TSMain.Items.Add(BTTypeAdd)
         TSMain.Items.Add(BTTypeEdit)
 
@@ -117,11 +117,11 @@ Public Class TTypesCard
         BTDataTypeUp.Enabled = False
         BTDataTypeDown.Enabled = False
 
-        BTDataTypeAdd.Image = My.Resources.Resources.add
-        BTDataTypeEdit.Image = My.Resources.Resources.edit
-        BTDataTypeDel.Image = My.Resources.Resources.del
-        BTDataTypeUp.Image = My.Resources.Resources.up
-        BTDataTypeDown.Image = My.Resources.Resources.down
+        BTDataTypeAdd.Image = My.Resources.add
+        BTDataTypeEdit.Image = My.Resources.edit
+        BTDataTypeDel.Image = My.Resources.del
+        BTDataTypeUp.Image = My.Resources.up
+        BTDataTypeDown.Image = My.Resources.down
 
         'add to tools
         TSTDataTypes.Items.Add(BTDataTypeAdd)
@@ -162,26 +162,26 @@ Public Class TTypesCard
         getPanel.Controls.Add(TSMain)
     End Sub
 
-    Private Sub BTTTypeAdd_Click() Handles BTTypeAdd.Click
+    Private Sub BTTypeAdd_Click() Handles BTTypeAdd.Click
         RaiseEvent addTType()
     End Sub
-    Private Sub BTTTypeEdit_Click() Handles BTTypeEdit.Click
+    Private Sub BTTypeEdit_Click() Handles BTTypeEdit.Click
         RaiseEvent editTType()
     End Sub
     'raises event, handled outside this class
-    Private Sub BTTDataTypeAdd_Click() Handles BTDataTypeAdd.Click
+    Private Sub BTDataTypeAdd_Click() Handles BTDataTypeAdd.Click
         RaiseEvent addTDataType()
     End Sub
-    Private Sub BTTDataTypeEdit_Click() Handles BTDataTypeEdit.Click
+    Private Sub BTDataTypeEdit_Click() Handles BTDataTypeEdit.Click
         RaiseEvent editTDataType()
     End Sub
-    Private Sub BTTDataTypeDel_Click() Handles BTDataTypeDel.Click
+    Private Sub BTDataTypeDel_Click() Handles BTDataTypeDel.Click
         RaiseEvent deleteTDataType()
     End Sub
-    Private Sub BTTDataTypeUp_Click() Handles BTDataTypeUp.Click
+    Private Sub BTDataTypeUp_Click() Handles BTDataTypeUp.Click
         RaiseEvent raiseTDataType()
     End Sub
-    Private Sub BTTDataTypeDown_Click() Handles BTDataTypeDown.Click
+    Private Sub BTDataTypeDown_Click() Handles BTDataTypeDown.Click
         RaiseEvent lowerTDataType()
     End Sub
 

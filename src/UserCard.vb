@@ -17,7 +17,7 @@ Public Class UserCard
     Public Event visitDelete()
 
     ' Test Events
-    Public Event testChange(ByVal vid As Integer)
+    Public Event testChange(ByVal tid As Integer)
     Public Event testAdd()
     Public Event testEdit()
     Public Event testDelete()
@@ -80,16 +80,16 @@ Public Class UserCard
         WUserDetails = New gInsideWindow("Στοιχεία Ασθενούς")
         WUserDetails.getPanel.Controls.Clear()
 
-        Dim c1 As New gDisplayPanel(10)
-        c1.smartAdd("Ημ/νία γέννησης:", customer.Birthdate?.ToShortDateString, False)
-        c1.smartAdd("Όνομα πατρός:", customer.Fathersname, False)
-        c1.smartAdd("Όνομα μητρός:", customer.Mothersname, False)
-        c1.smartAdd("Ασφάλεια:", customer.Insurance, False)
-        c1.smartAdd("ΑΜΚΑ:", customer.Amka, False)
-        c1.smartAdd("ΑΦΜ:", customer.Afm, False)
-        c1.smartAdd("Α.Τ.:", customer.At, False)
-        c1.smartAdd("Τηλ:", customer.Phones, False)
-        WUserDetails.getPanel.Controls.Add(c1)
+        Dim detailsPanel As New gDisplayPanel(10)
+        detailsPanel.smartAdd("Ημ/νία γέννησης:", customer.Birthdate?.ToShortDateString, False)
+        detailsPanel.smartAdd("Όνομα πατρός:", customer.Fathersname, False)
+        detailsPanel.smartAdd("Όνομα μητρός:", customer.Mothersname, False)
+        detailsPanel.smartAdd("Ασφάλεια:", customer.Insurance, False)
+        detailsPanel.smartAdd("ΑΜΚΑ:", customer.Amka, False)
+        detailsPanel.smartAdd("ΑΦΜ:", customer.Afm, False)
+        detailsPanel.smartAdd("Α.Τ.:", customer.At, False)
+        detailsPanel.smartAdd("Τηλ:", customer.Phones, False)
+        WUserDetails.getPanel.Controls.Add(detailsPanel)
     End Sub
 
     ' Προετοιμάζουμε τη γραμμή εργαλείων
@@ -194,7 +194,7 @@ Public Class UserCard
         TSVisits.Items.Add(BTVisitAdd)
         TSVisits.Items.Add(BTVisitEdit)
         TSVisits.Items.Add(BTVisitDelete)
-        WVisits.getpanel.Controls.Add(LBVisits)
+        WVisits.getPanel.Controls.Add(LBVisits)
         WVisits.getPanel.Controls.Add(TSVisits)
     End Sub
 
@@ -396,7 +396,7 @@ Public Class UserCard
         LBCustomers.Visible = False
     End Sub
 
-    Private Sub LBVisits_SelectedValueChanged() Handles LBVisits.SelectedIndexChanged
+    Private Sub LBVisits_SelectedIndexChanged() Handles LBVisits.SelectedIndexChanged
 
         If IsNothing(LBVisits.SelectedItem) Then
             BTVisitEdit.Enabled = False
@@ -418,7 +418,7 @@ Public Class UserCard
 
     End Sub
 
-    Private Sub LBTests_SelectedValueChanged() Handles LBTests.SelectedIndexChanged
+    Private Sub LBTests_SelectedIndexChanged() Handles LBTests.SelectedIndexChanged
 
 
         If IsNothing(LBTests.SelectedItem) Then
@@ -451,7 +451,7 @@ Public Class UserCard
         RaiseEvent customerEdit()
     End Sub
 
-    Private Sub btcustomerdelete_click() Handles BTCustomerDelete.Click
+    Private Sub BTCustomerDelete_Click() Handles BTCustomerDelete.Click
         RaiseEvent customerDelete()
     End Sub
 

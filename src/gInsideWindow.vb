@@ -7,7 +7,7 @@ Public Class gInsideWindow
     Inherits Panel
 
     Private PLMain As New Panel
-    Private title As New String("")
+    Private title As String = ""
     Private titleHeight As Integer = 22
 
     Public Sub New(ByVal aTitle As String, ByVal aSize As Size, ByVal aLoc As Point)
@@ -57,22 +57,22 @@ Public Class gInsideWindow
 
     End Sub
 
-    Protected Sub drawGraphics(ByVal e As Graphics)
+    Protected Sub drawGraphics(ByVal g As Graphics)
 
         ' Clears first because this also runs from OnResize, where old strokes would otherwise
         ' remain.
-        e.Clear(Me.BackColor)
+        g.Clear(Me.BackColor)
 
 
         Dim borderPen As New Pen(Color.LightGray)
 
         Dim titleGradientBrush As New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, titleHeight), Color.White, Color.LightGray)
 
-        e.FillRectangle(titleGradientBrush, 2, 2, Me.Width - 2, titleHeight)
-        e.DrawRectangle(borderPen, New Rectangle(2, 2, Me.Width - 3, Me.Height - 4))
-        e.DrawLine(borderPen, New Point(2, titleHeight), New Point(Me.Width - 2, titleHeight))
+        g.FillRectangle(titleGradientBrush, 2, 2, Me.Width - 2, titleHeight)
+        g.DrawRectangle(borderPen, New Rectangle(2, 2, Me.Width - 3, Me.Height - 4))
+        g.DrawLine(borderPen, New Point(2, titleHeight), New Point(Me.Width - 2, titleHeight))
 
-        e.DrawString(title, Me.Font, System.Drawing.Brushes.Black, New Point(6, 5))
+        g.DrawString(title, Me.Font, System.Drawing.Brushes.Black, New Point(6, 5))
         borderPen.Dispose()
         titleGradientBrush.Dispose()
 

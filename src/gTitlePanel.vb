@@ -41,8 +41,8 @@ Public Class gTitlePanel
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaint(e)
-        Dim bottomBorderPEn As New Pen(Color.FromArgb(141, 214, 217))
-        e.Graphics.DrawLine(bottomBorderPEn, New Point(4, 25), New Point(570, 25))
-        bottomBorderPEn.Dispose()
+        Dim bottomBorderPen As New Pen(Color.FromArgb(141, 214, 217))
+        e.Graphics.DrawLine(bottomBorderPen, New Point(4, 25), New Point(570, 25))
+        bottomBorderPen.Dispose()
     End Sub
 End Class
