@@ -49,7 +49,7 @@ Public Class AllergyCommunicator
     Private Function decodeMsg(ByVal aMessage As String) As AllergyMessage
         Dim msg As New AllergyMessage
 
-        Dim params As Array = aMessage.Split(New Char() {"|"c})
+        Dim params As Array = aMessage.Split(MSG_SEPARATOR.ToCharArray())
         msg.cmd = params(0)
         msg.param = params(1)
         Return msg

@@ -109,9 +109,9 @@ Public Class FMain
 
                     If myCurrentDBVersion = 2 Then
                         Try
-                            Const queryString3 As String = _
+                            Const queryString2 As String = _
                         "ALTER TABLE [Allergy].[dbo].[Pelates] ALTER COLUMN [amka] [nvarchar](15) NULL;"
-                            db.ExecuteCommand(queryString3)
+                            db.ExecuteCommand(queryString2)
                             myCurrentDBVersion += 1
                         Catch myError02 As Exception
                             MessageBox.Show(myError02.Message)
@@ -241,13 +241,13 @@ Public Class FMain
     ''' HandleCreated fires before Load, so myNetwork exists before any card can send or receive
     ''' messages.
     ''' </summary>
-    Private Sub FMain_handled(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.HandleCreated
+    Private Sub FMain_HandleCreated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.HandleCreated
         myNetwork = New AllergyCommunicator
     End Sub
 
     Private Sub prepareTools()
-        Dim myNewtSize As Single = 14
-        Dim myNewFont As New Font(Me.Font.FontFamily, myNewtSize, FontStyle.Bold, GraphicsUnit.Pixel)
+        Dim myNewFontSize As Single = 14
+        Dim myNewFont As New Font(Me.Font.FontFamily, myNewFontSize, FontStyle.Bold, GraphicsUnit.Pixel)
 
         WLeft = New gInsideWindow("Διαχείριση", New Size(130, Me.Height - 2), New Point(0, 0))
         WLeft.Dock = DockStyle.Left
@@ -984,7 +984,6 @@ Public Class FMain
 
         wb.Parent = Me
 
-        Dim PDocument As New PrintPreviewDialog
         wb.ShowPrintPreviewDialog()
         wb.Dispose()
 
@@ -997,14 +996,14 @@ Public Class FMain
 
         dbLoadSettings()
 
-        ' These are the distinct test types that have tdata rows in this test. Only myArr(0) is
-        ' used, for both the title and the rows, so the test needs at least one tdata row.
-        Dim myArr = Me.db.tdata.Join(db.tdatatypes, Function(td) td.Tdatatypeid, Function(dt) dt.Tdatatypeid, Function(td, dt) New With {.td = td, .dt = dt}).Join(db.ttypes, Function(v) v.dt.Ttypeid, Function(t) t.Ttypeid, Function(tmpx, t) New With {.td = tmpx.td, .dt = tmpx.dt, .t = t}).Where(Function(s) s.td.Tid = currentTest.Tid).Select(Function(s) New With {.Description = s.t.Description, .Ttypeid = s.t.Ttypeid}).Distinct.ToArray
+        ' These are the distinct test types that have tdata rows in this test. Only myTestTypes(0)
+        ' is used, for both the title and the rows, so the test needs at least one tdata row.
+        Dim myTestTypes = Me.db.tdata.Join(db.tdatatypes, Function(td) td.Tdatatypeid, Function(dt) dt.Tdatatypeid, Function(td, dt) New With {.td = td, .dt = dt}).Join(db.ttypes, Function(v) v.dt.Ttypeid, Function(t) t.Ttypeid, Function(tmpx, t) New With {.td = tmpx.td, .dt = tmpx.dt, .t = t}).Where(Function(s) s.td.Tid = currentTest.Tid).Select(Function(s) New With {.Description = s.t.Description, .Ttypeid = s.t.Ttypeid}).Distinct.ToArray
 
         ' This works as a left join. Every tdatatype of the test type appears, ordered by Orderid,
         ' even when this test has no value for it, and stringValue is then Nothing.
         Dim tData = Me.db.tdatatypes.SelectMany(Function(s) Me.db.tdata.Where(Function(v) v.Tdatatypeid = s.Tdatatypeid And v.Tid = Me.currentTest.Tid).DefaultIfEmpty, Function(s, td) New With {.s = s, .td = td}).
-                                     Where(Function(x) x.s.Ttypeid = myArr(0).Ttypeid).
+                                     Where(Function(x) x.s.Ttypeid = myTestTypes(0).Ttypeid).
                                      OrderBy(Function(x) x.s.Orderid).
                                      Select(Function(x) New With {.ID = x.s.Tdatatypeid, .AA = x.s.Orderid, .Desc1 = x.s.Desc1, .Desc2 = x.s.Desc2, .value = "", .stringValue = x.td.Stringvalue, .Category = x.s.Category}).ToArray
 
@@ -1033,7 +1032,7 @@ Public Class FMain
         tmpHTML = tmpHTML.Replace("#drextra#", currentSettings.Drextra)
         tmpHTML = tmpHTML.Replace("#theDate#", Today)
         tmpHTML = tmpHTML.Replace("#pName#", String.Format("{0} {1} ({2})", currentCustomer.Lastname, currentCustomer.Firstname, currentCustomer.Fathersname))
-        tmpHTML = tmpHTML.Replace("#testTitle#", myArr(0).Description)
+        tmpHTML = tmpHTML.Replace("#testTitle#", myTestTypes(0).Description)
         tmpHTML = tmpHTML.Replace("#testData#", testsHtml)
 
 
@@ -1044,7 +1043,6 @@ Public Class FMain
 
         wb.Parent = Me
 
-        Dim PDocument As New PrintPreviewDialog
         wb.ShowPrintPreviewDialog()
         wb.Dispose()
     End Sub
